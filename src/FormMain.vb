@@ -476,9 +476,9 @@ Public Class FormMain
                 TraceMsgBox("Zip error is " & strStdErrorz)
 
                 Dim output As String = zipProcT.StandardOutput.ReadToEnd
+                zipProcT.WaitForExit()
                 Dim retCode As String = zipProcT.ExitCode.ToString
 
-                zipProcT.WaitForExit()
                 zipProcT.Close()
 
                 PumpMessages()
@@ -809,9 +809,9 @@ Public Class FormMain
                 TraceMsgBox("Zip error is " & strStdErrorz)
 
                 Dim output As String = zipProcT.StandardOutput.ReadToEnd
+                zipProcT.WaitForExit()
                 Dim retCode As String = zipProcT.ExitCode.ToString
 
-                zipProcT.WaitForExit()
                 zipProcT.Close()
 
                 PumpMessages()
@@ -1439,9 +1439,9 @@ Public Class FormMain
                 TraceMsgBox("Zip error is " & strStdErrorz)
 
                 Dim output As String = zipProcT.StandardOutput.ReadToEnd
+                zipProcT.WaitForExit()
                 Dim retCode As String = zipProcT.ExitCode.ToString
 
-                zipProcT.WaitForExit()
                 zipProcT.Close()
 
                 PumpMessages()
