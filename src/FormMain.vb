@@ -348,6 +348,14 @@ Public Class FormMain
     ''' </summary>
     Private Sub Impl_Recover_Auto()
 
+        ' The file is asked for once here, so a cancel runs none of the methods.
+        If String.IsNullOrEmpty(Me.txtInputFile.Text) Then
+            SelectFile()
+        End If
+        If String.IsNullOrEmpty(Me.txtInputFile.Text) Then
+            Return
+        End If
+
         txtInputFile.Visible = False
         btnBrowse.Visible = False
         progressAuto.Visible = True
@@ -665,7 +673,11 @@ Public Class FormMain
                     ' Reordering these would delete the repaired file.
                     FileCopy(zipdoc, finalPath)
                 Catch
-
+                    ' A result that zip did not make, or that can't be copied out, fails the
+                    ' method here with the current directory restored, rather than opening a stale
+                    ' or missing file in Word.
+                    ChDir(bla)
+                    Throw
                 End Try
 
                 PumpMessages()
@@ -1011,7 +1023,8 @@ Public Class FormMain
                 Try
                     FileCopy(zipdoc, finalPath)
                 Catch
-
+                    ChDir(bla)
+                    Throw
                 End Try
 
                 PumpMessages()
@@ -1170,13 +1183,18 @@ Public Class FormMain
                 Dim stdErrorC As System.IO.StreamReader = coffProc.StandardError
                 Dim strStdErrorC As String = stdErrorC.ReadToEnd()
 
+                coffProc.WaitForExit()
+                coffProc.Close()
+
                 ' This word folder is directly under the temp root, not under an extract folder.
                 Dim tDir As String = Path.Combine(strTempFolder, "word")
                 Dim xmldoc As String = Path.Combine(tDir, "document.xml")
 
                 PumpMessages()
 
-                Dim bsTempDoc As String = ""
+                ' The result is zipped into the salvaged word folder, which is deleted once the
+                ' result is copied out.
+                Dim bsTempDoc As String = tDir
 
                 Dim xmlvalProc As New System.Diagnostics.Process
                 Dim docXmlPath As String = """" & xmldoc & """"
@@ -1307,7 +1325,8 @@ Public Class FormMain
                 Try
                     FileCopy(zipdoc, finalPath)
                 Catch
-
+                    ChDir(bla)
+                    Throw
                 End Try
 
                 PumpMessages()
@@ -1489,7 +1508,8 @@ Public Class FormMain
 
                             ' 7-Zip reports damaged entries on lines such as "Extracting
                             ' word\media\image1.png  CRC Failed". Stripping the marker words
-                            ' leaves the entry path relative to rd3.
+                            ' leaves the entry path, which is resolved against rd3. A path that is
+                            ' rooted or steps out of rd3 with ".." is left alone.
                             If line.IndexOf("CRC") <> -1 Or line.IndexOf("Data Error") <> -1 Then
                                 Try
                                     fileToDelete = line.Replace("Extracting", "")
@@ -1497,9 +1517,9 @@ Public Class FormMain
                                     fileToDelete = fileToDelete.Replace("Data Error", "")
                                     fileToDelete = fileToDelete.Trim()
 
-                                    Dim tmpFPath As String = System.IO.Path.Combine(rd3, fileToDelete)
+                                    Dim tmpFPath As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(rd3, fileToDelete))
 
-                                    If System.IO.File.Exists(tmpFPath) Then
+                                    If tmpFPath.StartsWith(System.IO.Path.GetFullPath(rd3) & System.IO.Path.DirectorySeparatorChar, StringComparison.Ordinal) AndAlso System.IO.File.Exists(tmpFPath) Then
                                         ' Any damaged entry named document.xml is kept so the
                                         ' truncate and recover steps below still run on it. Other
                                         ' damaged parts are removed and leave the package.
@@ -1643,7 +1663,8 @@ Public Class FormMain
                 Try
                     FileCopy(zipdoc, finalPath)
                 Catch
-
+                    ChDir(bla)
+                    Throw
                 End Try
 
                 PumpMessages()

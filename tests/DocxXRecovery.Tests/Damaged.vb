@@ -12,9 +12,10 @@ Module Damaged
 
     ''' <summary>
     ''' Writes "Damaged Report.docx": ten paragraphs, an end tag that matches no start tag, five
-    ''' more paragraphs, and a stored media part whose bytes no longer match their CRC.
+    ''' more paragraphs, and a stored part (the media part unless named) whose bytes no longer
+    ''' match their CRC.
     ''' </summary>
-    Function MakeDocument() As String
+    Function MakeDocument(Optional ByVal damagedPart As String = Media) As String
 
         Dim body As New Text.StringBuilder
         For i As Integer = 0 To 9
@@ -37,7 +38,7 @@ Module Damaged
             Write(package, "[Content_Types].xml", "<Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Default Extension=""png"" ContentType=""image/png""/></Types>")
             Write(package, "_rels/.rels", "<Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""word/document.xml""/></Relationships>")
             Write(package, "word/document.xml", "<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf & "<w:document xmlns:w=""http://schemas.openxmlformats.org/wordprocessingml/2006/main""><w:body>" & body.ToString & "</w:body></w:document>")
-            Using stream As Stream = package.CreateEntry(Media).Open()
+            Using stream As Stream = package.CreateEntry(damagedPart).Open()
                 stream.Write(picture, 0, picture.Length)
             End Using
         End Using
@@ -60,7 +61,7 @@ Module Damaged
     ''' Shows FormMain with the damaged document in its path box and the truncation amount set,
     ''' runs the click, and returns what the Word stand-in was given to open.
     ''' </summary>
-    Function Recover(ByVal click As Action(Of DocxXRecovery.FormMain), Optional ByVal amount As Decimal = 50) As String
+    Function Recover(ByVal click As Action(Of DocxXRecovery.FormMain), Optional ByVal amount As Decimal = 50, Optional ByVal damagedPart As String = Media) As String
 
         Dim opened As New StringWriter
         Dim console As TextWriter = System.Console.Out
@@ -68,7 +69,7 @@ Module Damaged
         Try
             Using form As New DocxXRecovery.FormMain
                 form.Show()
-                form.txtInputFile.Text = MakeDocument()
+                form.txtInputFile.Text = MakeDocument(damagedPart)
                 form.txtTruncationAmount.Value = amount
                 click(form)
             End Using

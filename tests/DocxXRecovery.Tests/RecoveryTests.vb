@@ -28,9 +28,13 @@ Public Class RecoveryTests
 
     <Fact>
     Public Sub Method3SalvagesIntoTheBlankPackage()
+        ' The drive's root, which a user may not write to, is no place for the result.
+        Dim atRoot As String = Path.Combine(Path.GetPathRoot(Damaged.Folder), Path.GetFileName(Damaged.Repaired))
+        File.Delete(atRoot)
         Assert.Equal(Damaged.Repaired, Damaged.Recover(Sub(form) form.menuitemMethod3.PerformClick()))
         AssertCutBeforeTheDamage()
         Assert.Equal(BlankParts, Damaged.Entries())
+        Assert.False(File.Exists(atRoot))
     End Sub
 
     <Fact>
@@ -38,6 +42,13 @@ Public Class RecoveryTests
         Assert.Equal(Damaged.Repaired, Damaged.Recover(Sub(form) form.menuitemMethod4.PerformClick()))
         AssertCutBeforeTheDamage()
         Assert.DoesNotContain(Damaged.Media, Damaged.Entries())
+    End Sub
+
+    <Fact>
+    Public Sub Method4DeletesNothingOutsideItsFolder()
+        ' Resolved against the extract folder, this damaged part's name is the document itself.
+        Damaged.Recover(Sub(form) form.menuitemMethod4.PerformClick(), damagedPart:="../../DocxXRecovery.Tests/Damaged Report.docx")
+        Assert.True(File.Exists(Path.Combine(Path.GetTempPath(), "DocxXRecovery.Tests", "Damaged Report.docx")))
     End Sub
 
     <Fact>
