@@ -291,8 +291,8 @@ Public Class FormMain
     Private Sub SelectFile()
         Dim dlgOpen As New OpenFileDialog()
         dlgOpen.Filter = "Microsoft Word Documents (*.docx;*.docm)|*.docx;*.docm|All files (*.*)|*.*||"
-        ' Restores the process's current directory after the dialog. bla, ChDir(bla) and
-        ' FileCopy("zip.exe") all depend on it staying where the tools are.
+        ' Restores the process's current directory after the dialog. startDir, ChDir(startDir)
+        ' and FileCopy("zip.exe") all depend on it staying where the tools are.
         dlgOpen.RestoreDirectory = True
         Dim result As DialogResult = dlgOpen.ShowDialog()
 
@@ -424,7 +424,7 @@ Public Class FormMain
                 Dim fileNameDir As String = Me.txtInputFile.Text
                 ' The current directory is saved before ChDir moves into the extract folder, so it
                 ' can be restored.
-                Dim bla As String = System.IO.Directory.GetCurrentDirectory()
+                Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
                 Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
@@ -629,7 +629,7 @@ Public Class FormMain
                 'Copy zip.exe to tempdir
                 Dim zipPath As String = Path.Combine(rd3, "zip.exe")
                 ' "zip.exe" is resolved against the current directory, so this relies on
-                ' ChDir(bla) having restored it at the end of any earlier run.
+                ' ChDir(startDir) having restored it at the end of any earlier run.
                 FileCopy("zip.exe", zipPath)
 
 
@@ -676,7 +676,7 @@ Public Class FormMain
                     ' A result that zip did not make, or that can't be copied out, fails the
                     ' method here with the current directory restored, rather than opening a stale
                     ' or missing file in Word.
-                    ChDir(bla)
+                    ChDir(startDir)
                     Throw
                 End Try
 
@@ -685,7 +685,7 @@ Public Class FormMain
                 ' The working directory must leave rd3 before rd3 is deleted below. Windows
                 ' refuses to delete a process's current directory. If an exception is thrown after
                 ' ChDir(rd3), the current directory stays inside the temp folder.
-                ChDir(bla)
+                ChDir(startDir)
 
                 Try
                     System.IO.File.Delete(bsFB)
@@ -767,7 +767,7 @@ Public Class FormMain
 
                 'Save Document Name and Directory of Document
                 Dim fileNameDir As String = Me.txtInputFile.Text
-                Dim bla As String = System.IO.Directory.GetCurrentDirectory()
+                Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
                 Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
@@ -1023,13 +1023,13 @@ Public Class FormMain
                 Try
                     FileCopy(zipdoc, finalPath)
                 Catch
-                    ChDir(bla)
+                    ChDir(startDir)
                     Throw
                 End Try
 
                 PumpMessages()
 
-                ChDir(bla)
+                ChDir(startDir)
 
                 Try
                     System.IO.File.Delete(bsFB)
@@ -1108,7 +1108,7 @@ Public Class FormMain
 
                 'Save Document Name and Directory of Document
                 Dim fileNameDir As String = Me.txtInputFile.Text
-                Dim bla As String = System.IO.Directory.GetCurrentDirectory()
+                Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
                 Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
@@ -1325,13 +1325,13 @@ Public Class FormMain
                 Try
                     FileCopy(zipdoc, finalPath)
                 Catch
-                    ChDir(bla)
+                    ChDir(startDir)
                     Throw
                 End Try
 
                 PumpMessages()
 
-                ChDir(bla)
+                ChDir(startDir)
 
                 PumpMessages()
 
@@ -1404,7 +1404,7 @@ Public Class FormMain
 
                 'Save Document Name and Directory of Document
                 Dim fileNameDir As String = Me.txtInputFile.Text
-                Dim bla As String = System.IO.Directory.GetCurrentDirectory()
+                Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
                 Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
@@ -1663,13 +1663,13 @@ Public Class FormMain
                 Try
                     FileCopy(zipdoc, finalPath)
                 Catch
-                    ChDir(bla)
+                    ChDir(startDir)
                     Throw
                 End Try
 
                 PumpMessages()
 
-                ChDir(bla)
+                ChDir(startDir)
 
                 Try
                     System.IO.File.Delete(bsFB)
