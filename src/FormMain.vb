@@ -492,16 +492,15 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim zipRName As String = "zipRepaired-" & UpdatedFileName
-                ' rd3 is the extract folder, named after the repaired zip without ".docx". For
+                ' The extract folder is named after the repaired zip without ".docx". For
                 ' example "My File.docx" gives %TEMP%\SavvyRecovery\zipRepaired-My_File.
-                Dim UpdatedFileName2 As String = DelFromRight(".docx", zipRName)
+                Dim extractDirName As String = DelFromRight(".docx", zipRName)
 
-                Dim tdirname As String = strTempFolder & "\" & UpdatedFileName2
-                Dim rd3 As String = tdirname
+                Dim extractDir As String = strTempFolder & "\" & extractDirName
 
                 Dim zipProc As New System.Diagnostics.Process
                 ' 7-Zip requires the output folder glued to -o with no space between them.
-                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & rd3 & """"
+                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
                 zipProc.StartInfo.Arguments = cmd
                 zipProc.StartInfo.UseShellExecute = False
@@ -531,7 +530,7 @@ Public Class FormMain
                 Dim xmlvalProc As New System.Diagnostics.Process
                 ' The path is already wrapped in quotes, so later argument strings append it
                 ' without adding their own.
-                Dim docXmlPath As String = """" & rd3 & "\word\document.xml" & """"
+                Dim docXmlPath As String = """" & extractDir & "\word\document.xml" & """"
                 xmlvalProc.StartInfo.FileName = "xmlval.exe"
                 xmlvalProc.StartInfo.Arguments = docXmlPath
                 xmlvalProc.StartInfo.UseShellExecute = False
@@ -627,19 +626,19 @@ Public Class FormMain
                 PumpMessages()
 
                 'Copy zip.exe to tempdir
-                Dim zipPath As String = Path.Combine(rd3, "zip.exe")
+                Dim zipPath As String = Path.Combine(extractDir, "zip.exe")
                 ' "zip.exe" is resolved against the current directory, so this relies on
                 ' ChDir(startDir) having restored it at the end of any earlier run.
                 FileCopy("zip.exe", zipPath)
 
 
-                Dim zipdoc As String = rd3 & "\qwr-repaired-" & UpdatedFileName
+                Dim zipdoc As String = extractDir & "\qwr-repaired-" & UpdatedFileName
                 ' The copied zip.exe sits in the folder being archived; -x keeps it out of the
                 ' package.
                 Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
                 ' Makes "*" match the package root, so archive entries get relative paths such as
                 ' word\document.xml, which a DOCX needs.
-                ChDir(rd3)
+                ChDir(extractDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
@@ -669,8 +668,8 @@ Public Class FormMain
                 Dim finalPath As String = Path.Combine(strTempFolder, nameOnly)
 
                 Try
-                    ' The result is copied out of rd3 before rd3 is deleted recursively below.
-                    ' Reordering these would delete the repaired file.
+                    ' The result is copied out of extractDir before extractDir is deleted
+                    ' recursively below. Reordering these would delete the repaired file.
                     FileCopy(zipdoc, finalPath)
                 Catch
                     ' A result that zip did not make, or that can't be copied out, fails the
@@ -682,9 +681,9 @@ Public Class FormMain
 
                 PumpMessages()
 
-                ' The working directory must leave rd3 before rd3 is deleted below. Windows
-                ' refuses to delete a process's current directory. If an exception is thrown after
-                ' ChDir(rd3), the current directory stays inside the temp folder.
+                ' The working directory must leave extractDir before extractDir is deleted below.
+                ' Windows refuses to delete a process's current directory. If an exception is thrown
+                ' after ChDir(extractDir), the current directory stays inside the temp folder.
                 ChDir(startDir)
 
                 Try
@@ -700,9 +699,9 @@ Public Class FormMain
                 End Try
 
                 Try
-                    ' Recursive, so the extracted package and the intermediate archive inside rd3
-                    ' both go.
-                    System.IO.Directory.Delete(rd3, True)
+                    ' Recursive, so the extracted package and the intermediate archive inside
+                    ' extractDir both go.
+                    System.IO.Directory.Delete(extractDir, True)
                 Catch
                 End Try
 
@@ -829,13 +828,12 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim zipRName As String = "zipRepaired-" & UpdatedFileName
-                Dim UpdatedFileName2 As String = DelFromRight(".docx", zipRName)
+                Dim extractDirName As String = DelFromRight(".docx", zipRName)
 
-                Dim tdirname As String = strTempFolder & "\" & UpdatedFileName2
-                Dim rd3 As String = tdirname
+                Dim extractDir As String = strTempFolder & "\" & extractDirName
 
                 Dim zipProc As New System.Diagnostics.Process
-                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & rd3 & """"
+                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
                 zipProc.StartInfo.Arguments = cmd
                 zipProc.StartInfo.UseShellExecute = False
@@ -893,7 +891,7 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim xmlvalProc As New System.Diagnostics.Process
-                Dim docXmlPath As String = """" & rd3 & "\word\document.xml" & """"
+                Dim docXmlPath As String = """" & extractDir & "\word\document.xml" & """"
                 xmlvalProc.StartInfo.FileName = "xmlval.exe"
                 xmlvalProc.StartInfo.Arguments = docXmlPath
                 xmlvalProc.StartInfo.UseShellExecute = False
@@ -984,13 +982,13 @@ Public Class FormMain
                 FileCopy("zip.exe", zipPath)
                 ' Overwrites the template's main part with the repaired one. Everything else in
                 ' the result comes from the blank package.
-                FileCopy(rd3 & "\word\document.xml", dirBaFB & "\word\document.xml")
+                FileCopy(extractDir & "\word\document.xml", dirBaFB & "\word\document.xml")
 
 
-                Dim zipdoc As String = rd3 & "\qwr-repaired-" & UpdatedFileName
+                Dim zipdoc As String = extractDir & "\qwr-repaired-" & UpdatedFileName
                 Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
                 ' The archive is built from the Blank folder, while its output path zipdoc still
-                ' points into rd3.
+                ' points into extractDir.
                 ChDir(dirBaFB)
 
                 Dim zipProc2 As New System.Diagnostics.Process
@@ -1044,7 +1042,7 @@ Public Class FormMain
                 End Try
 
                 Try
-                    System.IO.Directory.Delete(rd3, True)
+                    System.IO.Directory.Delete(extractDir, True)
                 Catch
                 End Try
 
@@ -1466,13 +1464,12 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim zipRName As String = "zipRepaired-" & UpdatedFileName
-                Dim UpdatedFileName2 As String = DelFromRight(".docx", zipRName)
+                Dim extractDirName As String = DelFromRight(".docx", zipRName)
 
-                Dim tdirname As String = strTempFolder & "\" & UpdatedFileName2
-                Dim rd3 As String = tdirname
+                Dim extractDir As String = strTempFolder & "\" & extractDirName
 
                 Dim zipProc As New System.Diagnostics.Process
-                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & rd3 & """"
+                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
                 zipProc.StartInfo.Arguments = cmd
                 zipProc.StartInfo.UseShellExecute = False
@@ -1508,8 +1505,8 @@ Public Class FormMain
 
                             ' 7-Zip reports damaged entries on lines such as "Extracting
                             ' word\media\image1.png  CRC Failed". Stripping the marker words
-                            ' leaves the entry path, which is resolved against rd3. A path that is
-                            ' rooted or steps out of rd3 with ".." is left alone.
+                            ' leaves the entry path, which is resolved against extractDir. A path
+                            ' that is rooted or steps out of extractDir with ".." is left alone.
                             If line.IndexOf("CRC") <> -1 Or line.IndexOf("Data Error") <> -1 Then
                                 Try
                                     fileToDelete = line.Replace("Extracting", "")
@@ -1517,9 +1514,9 @@ Public Class FormMain
                                     fileToDelete = fileToDelete.Replace("Data Error", "")
                                     fileToDelete = fileToDelete.Trim()
 
-                                    Dim tmpFPath As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(rd3, fileToDelete))
+                                    Dim tmpFPath As String = System.IO.Path.GetFullPath(System.IO.Path.Combine(extractDir, fileToDelete))
 
-                                    If tmpFPath.StartsWith(System.IO.Path.GetFullPath(rd3) & System.IO.Path.DirectorySeparatorChar, StringComparison.Ordinal) AndAlso System.IO.File.Exists(tmpFPath) Then
+                                    If tmpFPath.StartsWith(System.IO.Path.GetFullPath(extractDir) & System.IO.Path.DirectorySeparatorChar, StringComparison.Ordinal) AndAlso System.IO.File.Exists(tmpFPath) Then
                                         ' Any damaged entry named document.xml is kept so the
                                         ' truncate and recover steps below still run on it. Other
                                         ' damaged parts are removed and leave the package.
@@ -1538,7 +1535,7 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim xmlvalProc As New System.Diagnostics.Process
-                Dim docXmlPath As String = """" & rd3 & "\word\document.xml" & """"
+                Dim docXmlPath As String = """" & extractDir & "\word\document.xml" & """"
                 xmlvalProc.StartInfo.FileName = "xmlval.exe"
                 xmlvalProc.StartInfo.Arguments = docXmlPath
                 xmlvalProc.StartInfo.UseShellExecute = False
@@ -1625,13 +1622,13 @@ Public Class FormMain
                 PumpMessages()
 
                 'Copy zip.exe to tempdir
-                Dim zipPath As String = Path.Combine(rd3, "zip.exe")
+                Dim zipPath As String = Path.Combine(extractDir, "zip.exe")
                 FileCopy("zip.exe", zipPath)
 
 
-                Dim zipdoc As String = rd3 & "\qwr-repaired-" & UpdatedFileName
+                Dim zipdoc As String = extractDir & "\qwr-repaired-" & UpdatedFileName
                 Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
-                ChDir(rd3)
+                ChDir(extractDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
@@ -1684,7 +1681,7 @@ Public Class FormMain
                 End Try
 
                 Try
-                    System.IO.Directory.Delete(rd3, True)
+                    System.IO.Directory.Delete(extractDir, True)
                 Catch
                 End Try
 
