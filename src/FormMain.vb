@@ -425,7 +425,6 @@ Public Class FormMain
                 ' The current directory is saved before ChDir moves into the extract folder, so it
                 ' can be restored.
                 Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
-                Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
 
@@ -439,8 +438,6 @@ Public Class FormMain
 
                 'Add an FN to the begining of Updated filename
                 Dim bsFN = "zipRepaired-" & UpdatedFileName & ".zip"
-                Dim fpX As String = DelFromRight(newfilename, fileNameDir)
-                Dim newfileNameDirBS As String = fpX & bsFN
 
                 'Check if temp directory exists
                 If System.IO.Directory.Exists(strTempFolder) Then
@@ -483,10 +480,7 @@ Public Class FormMain
                 TraceMsgBox("Zip output is " & strStdOutputz)
                 TraceMsgBox("Zip error is " & strStdErrorz)
 
-                Dim output As String = zipProcT.StandardOutput.ReadToEnd
                 zipProcT.WaitForExit()
-                Dim retCode As String = zipProcT.ExitCode.ToString
-
                 zipProcT.Close()
 
                 PumpMessages()
@@ -767,7 +761,6 @@ Public Class FormMain
                 'Save Document Name and Directory of Document
                 Dim fileNameDir As String = Me.txtInputFile.Text
                 Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
-                Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
 
@@ -781,8 +774,6 @@ Public Class FormMain
 
                 'Add an FN to the begining of Updated filename
                 Dim bsFN = "zipRepaired-" & UpdatedFileName & ".zip"
-                Dim fpX As String = DelFromRight(newfilename, fileNameDir)
-                Dim newfileNameDirBS As String = fpX & bsFN
 
                 'Check if temp directory exists
                 If System.IO.Directory.Exists(strTempFolder) Then
@@ -819,10 +810,7 @@ Public Class FormMain
                 TraceMsgBox("Zip output is " & strStdOutputz)
                 TraceMsgBox("Zip error is " & strStdErrorz)
 
-                Dim output As String = zipProcT.StandardOutput.ReadToEnd
                 zipProcT.WaitForExit()
-                Dim retCode As String = zipProcT.ExitCode.ToString
-
                 zipProcT.Close()
 
                 PumpMessages()
@@ -1107,7 +1095,6 @@ Public Class FormMain
                 'Save Document Name and Directory of Document
                 Dim fileNameDir As String = Me.txtInputFile.Text
                 Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
-                Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
 
@@ -1118,11 +1105,6 @@ Public Class FormMain
                 'Replace Spaces in filename with _
 
                 Dim UpdatedFileName As String = newfilename.Trim.Replace(" ", "_")
-
-                'Add an FN to the begining of Updated filename
-                Dim bsFN As String = "zipRepaired-" & UpdatedFileName & ".zip"
-                Dim fpX As String = DelFromRight(newfilename, fileNameDir)
-                Dim newfileNameDirBS As String = fpX & bsFN
 
                 'Check if temp directory exists
                 If System.IO.Directory.Exists(strTempFolder) Then
@@ -1403,7 +1385,6 @@ Public Class FormMain
                 'Save Document Name and Directory of Document
                 Dim fileNameDir As String = Me.txtInputFile.Text
                 Dim startDir As String = System.IO.Directory.GetCurrentDirectory()
-                Dim newfileNameDir As String = fileNameDir & ".zip"
 
                 Dim infoReader As System.IO.FileInfo
 
@@ -1417,8 +1398,6 @@ Public Class FormMain
 
                 'Add an FN to the begining of Updated filename
                 Dim bsFN = "zipRepaired-" & UpdatedFileName & ".zip"
-                Dim fpX As String = DelFromRight(newfilename, fileNameDir)
-                Dim newfileNameDirBS As String = fpX & bsFN
 
                 'Check if temp directory exists
                 If System.IO.Directory.Exists(strTempFolder) Then
@@ -1455,10 +1434,7 @@ Public Class FormMain
                 TraceMsgBox("Zip output is " & strStdOutputz)
                 TraceMsgBox("Zip error is " & strStdErrorz)
 
-                Dim output As String = zipProcT.StandardOutput.ReadToEnd
                 zipProcT.WaitForExit()
-                Dim retCode As String = zipProcT.ExitCode.ToString
-
                 zipProcT.Close()
 
                 PumpMessages()
