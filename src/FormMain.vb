@@ -436,8 +436,8 @@ Public Class FormMain
 
                 Dim UpdatedFileName As String = newfilename.Trim.Replace(" ", "_")
 
-                'Add an FN to the begining of Updated filename
-                Dim bsFN = "zipRepaired-" & UpdatedFileName & ".zip"
+                'Add zipRepaired- to the beginning of Updated filename
+                Dim repairedZipName = "zipRepaired-" & UpdatedFileName & ".zip"
 
                 'Check if temp directory exists
                 If System.IO.Directory.Exists(strTempFolder) Then
@@ -452,8 +452,8 @@ Public Class FormMain
                 'Copy Document to temp directory
                 FileCopy(fileNameDir, tempDoc)
 
-                Dim bsFB As String = strTempFolder & "\" & bsFN
-                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & bsFB & """"
+                Dim repairedZip As String = strTempFolder & "\" & repairedZipName
+                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
                 PumpMessages()
 
                 Dim zipProcT As New System.Diagnostics.Process
@@ -494,7 +494,7 @@ Public Class FormMain
 
                 Dim zipProc As New System.Diagnostics.Process
                 ' 7-Zip requires the output folder glued to -o with no space between them.
-                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & extractDir & """"
+                Dim cmd As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
                 zipProc.StartInfo.Arguments = cmd
                 zipProc.StartInfo.UseShellExecute = False
@@ -681,7 +681,7 @@ Public Class FormMain
                 ChDir(startDir)
 
                 Try
-                    System.IO.File.Delete(bsFB)
+                    System.IO.File.Delete(repairedZip)
                 Catch
                 End Try
 
@@ -772,8 +772,8 @@ Public Class FormMain
 
                 Dim UpdatedFileName As String = newfilename.Trim.Replace(" ", "_")
 
-                'Add an FN to the begining of Updated filename
-                Dim bsFN = "zipRepaired-" & UpdatedFileName & ".zip"
+                'Add zipRepaired- to the beginning of Updated filename
+                Dim repairedZipName = "zipRepaired-" & UpdatedFileName & ".zip"
 
                 'Check if temp directory exists
                 If System.IO.Directory.Exists(strTempFolder) Then
@@ -786,8 +786,8 @@ Public Class FormMain
                 'Copy Document to temp directory
                 FileCopy(fileNameDir, tempDoc)
 
-                Dim bsFB As String = strTempFolder & "\" & bsFN
-                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & bsFB & """"
+                Dim repairedZip As String = strTempFolder & "\" & repairedZipName
+                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
                 PumpMessages()
 
                 Dim zipProcT As New System.Diagnostics.Process
@@ -821,7 +821,7 @@ Public Class FormMain
                 Dim extractDir As String = strTempFolder & "\" & extractDirName
 
                 Dim zipProc As New System.Diagnostics.Process
-                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & extractDir & """"
+                Dim cmd As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
                 zipProc.StartInfo.Arguments = cmd
                 zipProc.StartInfo.UseShellExecute = False
@@ -1018,7 +1018,7 @@ Public Class FormMain
                 ChDir(startDir)
 
                 Try
-                    System.IO.File.Delete(bsFB)
+                    System.IO.File.Delete(repairedZip)
                 Catch
                 End Try
 
@@ -1396,8 +1396,8 @@ Public Class FormMain
 
                 Dim UpdatedFileName As String = newfilename.Trim.Replace(" ", "_")
 
-                'Add an FN to the begining of Updated filename
-                Dim bsFN = "zipRepaired-" & UpdatedFileName & ".zip"
+                'Add zipRepaired- to the beginning of Updated filename
+                Dim repairedZipName = "zipRepaired-" & UpdatedFileName & ".zip"
 
                 'Check if temp directory exists
                 If System.IO.Directory.Exists(strTempFolder) Then
@@ -1410,8 +1410,8 @@ Public Class FormMain
                 'Copy Document to temp directory
                 FileCopy(fileNameDir, tempDoc)
 
-                Dim bsFB As String = strTempFolder & "\" & bsFN
-                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & bsFB & """"
+                Dim repairedZip As String = strTempFolder & "\" & repairedZipName
+                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
                 PumpMessages()
 
                 Dim zipProcT As New System.Diagnostics.Process
@@ -1445,7 +1445,7 @@ Public Class FormMain
                 Dim extractDir As String = strTempFolder & "\" & extractDirName
 
                 Dim zipProc As New System.Diagnostics.Process
-                Dim cmd As String = "x " & """" & bsFB & """" & " -o" & """" & extractDir & """"
+                Dim cmd As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
                 zipProc.StartInfo.Arguments = cmd
                 zipProc.StartInfo.UseShellExecute = False
@@ -1645,7 +1645,7 @@ Public Class FormMain
                 ChDir(startDir)
 
                 Try
-                    System.IO.File.Delete(bsFB)
+                    System.IO.File.Delete(repairedZip)
                 Catch
                 End Try
 
