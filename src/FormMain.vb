@@ -848,21 +848,21 @@ Public Class FormMain
 
                 ' The Blank resource is written to a temp file because 7z.exe needs a file path to
                 ' extract.
-                Dim tBaFB As String = System.IO.Path.GetTempFileName
-                System.IO.File.WriteAllBytes(tBaFB, My.Resources.Blank)
-                Dim dirBaFB As String = Path.Combine(strTempFolder, "Blank")
+                Dim blankFile As String = System.IO.Path.GetTempFileName
+                System.IO.File.WriteAllBytes(blankFile, My.Resources.Blank)
+                Dim blankDir As String = Path.Combine(strTempFolder, "Blank")
 
-                If System.IO.Directory.Exists(dirBaFB) Then
+                If System.IO.Directory.Exists(blankDir) Then
                     ' A stale Blank folder from an earlier run is removed, so only the fresh
                     ' template is packaged.
-                    System.IO.Directory.Delete(dirBaFB, True)
+                    System.IO.Directory.Delete(blankDir, True)
                 End If
 
-                System.IO.Directory.CreateDirectory(dirBaFB)
+                System.IO.Directory.CreateDirectory(blankDir)
 
                 zipProc = New System.Diagnostics.Process
                 zipProc.StartInfo.FileName = "7z.exe"
-                zipProc.StartInfo.Arguments = "x " & """" & tBaFB & """" & " -o" & """" & dirBaFB & """"
+                zipProc.StartInfo.Arguments = "x " & """" & blankFile & """" & " -o" & """" & blankDir & """"
                 zipProc.StartInfo.UseShellExecute = False
                 zipProc.StartInfo.RedirectStandardError = True
                 zipProc.StartInfo.RedirectStandardInput = True
@@ -874,7 +874,7 @@ Public Class FormMain
                 zipProc.Close()
                 ' The temp file from GetTempFileName is not under SavvyRecovery, so it is deleted
                 ' here rather than at startup.
-                System.IO.File.Delete(tBaFB)
+                System.IO.File.Delete(blankFile)
 
                 PumpMessages()
 
@@ -966,18 +966,18 @@ Public Class FormMain
                 PumpMessages()
 
                 'Copy zip.exe to tempdir
-                Dim zipPath As String = Path.Combine(dirBaFB, "zip.exe")
+                Dim zipPath As String = Path.Combine(blankDir, "zip.exe")
                 FileCopy("zip.exe", zipPath)
                 ' Overwrites the template's main part with the repaired one. Everything else in
                 ' the result comes from the blank package.
-                FileCopy(extractDir & "\word\document.xml", dirBaFB & "\word\document.xml")
+                FileCopy(extractDir & "\word\document.xml", blankDir & "\word\document.xml")
 
 
                 Dim zipdoc As String = extractDir & "\qwr-repaired-" & UpdatedFileName
                 Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
                 ' The archive is built from the Blank folder, while its output path zipdoc still
                 ' points into extractDir.
-                ChDir(dirBaFB)
+                ChDir(blankDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
@@ -1037,7 +1037,7 @@ Public Class FormMain
                 Try
                     ' Both the extract folder and the Blank folder are removed after the result is
                     ' copied to finalPath.
-                    System.IO.Directory.Delete(dirBaFB, True)
+                    System.IO.Directory.Delete(blankDir, True)
                 Catch
                 End Try
 
@@ -1119,19 +1119,19 @@ Public Class FormMain
 
                 PumpMessages()
 
-                Dim tBaFB As String = System.IO.Path.GetTempFileName
-                System.IO.File.WriteAllBytes(tBaFB, My.Resources.Blank)
-                Dim dirBaFB As String = Path.Combine(strTempFolder, "Blank")
+                Dim blankFile As String = System.IO.Path.GetTempFileName
+                System.IO.File.WriteAllBytes(blankFile, My.Resources.Blank)
+                Dim blankDir As String = Path.Combine(strTempFolder, "Blank")
 
-                If System.IO.Directory.Exists(dirBaFB) Then
-                    System.IO.Directory.Delete(dirBaFB, True)
+                If System.IO.Directory.Exists(blankDir) Then
+                    System.IO.Directory.Delete(blankDir, True)
                 End If
 
-                System.IO.Directory.CreateDirectory(dirBaFB)
+                System.IO.Directory.CreateDirectory(blankDir)
 
                 Dim zipProc As New System.Diagnostics.Process
                 zipProc.StartInfo.FileName = "7z.exe"
-                zipProc.StartInfo.Arguments = "x " & """" & tBaFB & """" & " -o" & """" & dirBaFB & """"
+                zipProc.StartInfo.Arguments = "x " & """" & blankFile & """" & " -o" & """" & blankDir & """"
                 zipProc.StartInfo.UseShellExecute = False
                 zipProc.StartInfo.RedirectStandardError = True
                 zipProc.StartInfo.RedirectStandardInput = True
@@ -1141,7 +1141,7 @@ Public Class FormMain
                 zipProc.StandardInput.WriteLine("u")
                 zipProc.WaitForExit()
                 zipProc.Close()
-                System.IO.File.Delete(tBaFB)
+                System.IO.File.Delete(blankFile)
                 PumpMessages()
 
                 ' coffec.exe's output is read but not traced. The steps below expect document.xml
@@ -1167,14 +1167,10 @@ Public Class FormMain
                 coffProc.Close()
 
                 ' This word folder is directly under the temp root, not under an extract folder.
-                Dim tDir As String = Path.Combine(strTempFolder, "word")
-                Dim xmldoc As String = Path.Combine(tDir, "document.xml")
+                Dim wordDir As String = Path.Combine(strTempFolder, "word")
+                Dim xmldoc As String = Path.Combine(wordDir, "document.xml")
 
                 PumpMessages()
-
-                ' The result is zipped into the salvaged word folder, which is deleted once the
-                ' result is copied out.
-                Dim bsTempDoc As String = tDir
 
                 Dim xmlvalProc As New System.Diagnostics.Process
                 Dim docXmlPath As String = """" & xmldoc & """"
@@ -1264,16 +1260,18 @@ Public Class FormMain
                 PumpMessages()
 
                 'Copy zip.exe to tempdir
-                Dim zipPath As String = Path.Combine(dirBaFB, "zip.exe")
+                Dim zipPath As String = Path.Combine(blankDir, "zip.exe")
                 FileCopy("zip.exe", zipPath)
                 ' Same transplant as method 2: the repaired main part replaces the template's
                 ' document.xml.
-                FileCopy(xmldoc, dirBaFB & "\word\document.xml")
+                FileCopy(xmldoc, blankDir & "\word\document.xml")
 
 
-                Dim zipdoc As String = bsTempDoc & "\qwr-repaired-" & UpdatedFileName
+                ' The result is zipped into the salvaged word folder, which is deleted once the
+                ' result is copied out.
+                Dim zipdoc As String = wordDir & "\qwr-repaired-" & UpdatedFileName
                 Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
-                ChDir(dirBaFB)
+                ChDir(blankDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
@@ -1321,12 +1319,12 @@ Public Class FormMain
                 End Try
 
                 Try
-                    System.IO.Directory.Delete(bsTempDoc, True)
+                    System.IO.Directory.Delete(wordDir, True)
                 Catch
                 End Try
 
                 Try
-                    System.IO.Directory.Delete(dirBaFB, True)
+                    System.IO.Directory.Delete(blankDir, True)
                 Catch
                 End Try
 
