@@ -453,12 +453,12 @@ Public Class FormMain
                 FileCopy(fileNameDir, tempDoc)
 
                 Dim repairedZip As String = strTempFolder & "\" & repairedZipName
-                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
+                Dim cmdZipFix As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
                 PumpMessages()
 
                 Dim zipProcT As New System.Diagnostics.Process
                 zipProcT.StartInfo.FileName = "zip.exe"
-                zipProcT.StartInfo.Arguments = cmd1
+                zipProcT.StartInfo.Arguments = cmdZipFix
                 zipProcT.StartInfo.UseShellExecute = False
                 zipProcT.StartInfo.RedirectStandardError = True
                 zipProcT.StartInfo.RedirectStandardInput = True
@@ -494,9 +494,9 @@ Public Class FormMain
 
                 Dim zipProc As New System.Diagnostics.Process
                 ' 7-Zip requires the output folder glued to -o with no space between them.
-                Dim cmd As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
+                Dim cmdExtract As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
-                zipProc.StartInfo.Arguments = cmd
+                zipProc.StartInfo.Arguments = cmdExtract
                 zipProc.StartInfo.UseShellExecute = False
                 zipProc.StartInfo.RedirectStandardError = True
                 zipProc.StartInfo.RedirectStandardInput = True
@@ -567,10 +567,10 @@ Public Class FormMain
                 sTruncPos = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
-                Dim cmd12 As String = docXmlPath & " " & sTruncPos
+                Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
 
                 truncProc.StartInfo.FileName = "trunc.exe"
-                truncProc.StartInfo.Arguments = cmd12
+                truncProc.StartInfo.Arguments = cmdTrunc
                 truncProc.StartInfo.UseShellExecute = False
                 truncProc.StartInfo.RedirectStandardError = True
                 truncProc.StartInfo.RedirectStandardOutput = True
@@ -595,9 +595,9 @@ Public Class FormMain
                 Dim xmlRecProc As New System.Diagnostics.Process
                 ' Input and output are the same file, so the recovered XML replaces the truncated
                 ' document.xml in place.
-                Dim cmd2 As String = "--recover " & docXmlPath & " -o " & docXmlPath
+                Dim cmdRecover As String = "--recover " & docXmlPath & " -o " & docXmlPath
                 xmlRecProc.StartInfo.FileName = "xmllint.exe"
-                xmlRecProc.StartInfo.Arguments = cmd2
+                xmlRecProc.StartInfo.Arguments = cmdRecover
                 xmlRecProc.StartInfo.UseShellExecute = False
                 xmlRecProc.StartInfo.RedirectStandardError = True
                 xmlRecProc.StartInfo.RedirectStandardOutput = True
@@ -629,14 +629,14 @@ Public Class FormMain
                 Dim zipdoc As String = extractDir & "\qwr-repaired-" & UpdatedFileName
                 ' The copied zip.exe sits in the folder being archived; -x keeps it out of the
                 ' package.
-                Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
+                Dim cmdZip As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
                 ' Makes "*" match the package root, so archive entries get relative paths such as
                 ' word\document.xml, which a DOCX needs.
                 ChDir(extractDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
-                zipProc2.StartInfo.Arguments = cmd3
+                zipProc2.StartInfo.Arguments = cmdZip
                 zipProc2.StartInfo.UseShellExecute = False
                 zipProc2.StartInfo.CreateNoWindow = True
                 zipProc2.StartInfo.RedirectStandardError = True
@@ -787,12 +787,12 @@ Public Class FormMain
                 FileCopy(fileNameDir, tempDoc)
 
                 Dim repairedZip As String = strTempFolder & "\" & repairedZipName
-                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
+                Dim cmdZipFix As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
                 PumpMessages()
 
                 Dim zipProcT As New System.Diagnostics.Process
                 zipProcT.StartInfo.FileName = "zip.exe"
-                zipProcT.StartInfo.Arguments = cmd1
+                zipProcT.StartInfo.Arguments = cmdZipFix
                 zipProcT.StartInfo.UseShellExecute = False
                 zipProcT.StartInfo.RedirectStandardError = True
                 zipProcT.StartInfo.RedirectStandardInput = True
@@ -821,9 +821,9 @@ Public Class FormMain
                 Dim extractDir As String = strTempFolder & "\" & extractDirName
 
                 Dim zipProc As New System.Diagnostics.Process
-                Dim cmd As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
+                Dim cmdExtract As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
-                zipProc.StartInfo.Arguments = cmd
+                zipProc.StartInfo.Arguments = cmdExtract
                 zipProc.StartInfo.UseShellExecute = False
                 zipProc.StartInfo.RedirectStandardError = True
                 zipProc.StartInfo.RedirectStandardInput = True
@@ -915,10 +915,10 @@ Public Class FormMain
                 sTruncPos = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
-                Dim cmd12 As String = docXmlPath & " " & sTruncPos
+                Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
 
                 truncProc.StartInfo.FileName = "trunc.exe"
-                truncProc.StartInfo.Arguments = cmd12
+                truncProc.StartInfo.Arguments = cmdTrunc
                 truncProc.StartInfo.UseShellExecute = False
                 truncProc.StartInfo.RedirectStandardError = True
                 truncProc.StartInfo.RedirectStandardOutput = True
@@ -941,9 +941,9 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim xmlRecProc As New System.Diagnostics.Process
-                Dim cmd2 As String = "--recover " & docXmlPath & " -o " & docXmlPath
+                Dim cmdRecover As String = "--recover " & docXmlPath & " -o " & docXmlPath
                 xmlRecProc.StartInfo.FileName = "xmllint.exe"
-                xmlRecProc.StartInfo.Arguments = cmd2
+                xmlRecProc.StartInfo.Arguments = cmdRecover
                 xmlRecProc.StartInfo.UseShellExecute = False
                 xmlRecProc.StartInfo.RedirectStandardError = True
                 xmlRecProc.StartInfo.RedirectStandardOutput = True
@@ -974,14 +974,14 @@ Public Class FormMain
 
 
                 Dim zipdoc As String = extractDir & "\qwr-repaired-" & UpdatedFileName
-                Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
+                Dim cmdZip As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
                 ' The archive is built from the Blank folder, while its output path zipdoc still
                 ' points into extractDir.
                 ChDir(blankDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
-                zipProc2.StartInfo.Arguments = cmd3
+                zipProc2.StartInfo.Arguments = cmdZip
                 zipProc2.StartInfo.UseShellExecute = False
                 zipProc2.StartInfo.CreateNoWindow = True
                 zipProc2.StartInfo.RedirectStandardError = True
@@ -1147,9 +1147,9 @@ Public Class FormMain
                 ' coffec.exe's output is read but not traced. The steps below expect document.xml
                 ' at SavvyRecovery\word\document.xml.
                 Dim coffProc As New System.Diagnostics.Process
-                Dim cmd As String = "-x " & """" & tempDoc & """"
+                Dim cmdSalvage As String = "-x " & """" & tempDoc & """"
                 coffProc.StartInfo.FileName = "coffec.exe"
-                coffProc.StartInfo.Arguments = cmd
+                coffProc.StartInfo.Arguments = cmdSalvage
                 coffProc.StartInfo.UseShellExecute = False
                 coffProc.StartInfo.RedirectStandardError = True
                 coffProc.StartInfo.RedirectStandardInput = True
@@ -1209,10 +1209,10 @@ Public Class FormMain
                 sTruncPos = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
-                Dim cmd12 As String = docXmlPath & " " & sTruncPos
+                Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
 
                 truncProc.StartInfo.FileName = "trunc.exe"
-                truncProc.StartInfo.Arguments = cmd12
+                truncProc.StartInfo.Arguments = cmdTrunc
                 truncProc.StartInfo.UseShellExecute = False
                 truncProc.StartInfo.RedirectStandardError = True
                 truncProc.StartInfo.RedirectStandardOutput = True
@@ -1235,9 +1235,9 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim xmlRecProc As New System.Diagnostics.Process
-                Dim cmd2 As String = "--recover " & docXmlPath & " -o " & docXmlPath
+                Dim cmdRecover As String = "--recover " & docXmlPath & " -o " & docXmlPath
                 xmlRecProc.StartInfo.FileName = "xmllint.exe"
-                xmlRecProc.StartInfo.Arguments = cmd2
+                xmlRecProc.StartInfo.Arguments = cmdRecover
                 xmlRecProc.StartInfo.UseShellExecute = False
                 xmlRecProc.StartInfo.RedirectStandardError = True
                 xmlRecProc.StartInfo.RedirectStandardOutput = True
@@ -1270,12 +1270,12 @@ Public Class FormMain
                 ' The result is zipped into the salvaged word folder, which is deleted once the
                 ' result is copied out.
                 Dim zipdoc As String = wordDir & "\qwr-repaired-" & UpdatedFileName
-                Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
+                Dim cmdZip As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
                 ChDir(blankDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
-                zipProc2.StartInfo.Arguments = cmd3
+                zipProc2.StartInfo.Arguments = cmdZip
                 zipProc2.StartInfo.UseShellExecute = False
                 zipProc2.StartInfo.CreateNoWindow = True
                 zipProc2.StartInfo.RedirectStandardError = True
@@ -1409,12 +1409,12 @@ Public Class FormMain
                 FileCopy(fileNameDir, tempDoc)
 
                 Dim repairedZip As String = strTempFolder & "\" & repairedZipName
-                Dim cmd1 As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
+                Dim cmdZipFix As String = "-FF """ & tempDoc & """ " & "--out " & """" & repairedZip & """"
                 PumpMessages()
 
                 Dim zipProcT As New System.Diagnostics.Process
                 zipProcT.StartInfo.FileName = "zip.exe"
-                zipProcT.StartInfo.Arguments = cmd1
+                zipProcT.StartInfo.Arguments = cmdZipFix
                 zipProcT.StartInfo.UseShellExecute = False
                 zipProcT.StartInfo.RedirectStandardError = True
                 zipProcT.StartInfo.RedirectStandardInput = True
@@ -1443,9 +1443,9 @@ Public Class FormMain
                 Dim extractDir As String = strTempFolder & "\" & extractDirName
 
                 Dim zipProc As New System.Diagnostics.Process
-                Dim cmd As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
+                Dim cmdExtract As String = "x " & """" & repairedZip & """" & " -o" & """" & extractDir & """"
                 zipProc.StartInfo.FileName = "7z.exe"
-                zipProc.StartInfo.Arguments = cmd
+                zipProc.StartInfo.Arguments = cmdExtract
                 zipProc.StartInfo.UseShellExecute = False
                 zipProc.StartInfo.RedirectStandardError = True
                 zipProc.StartInfo.RedirectStandardInput = True
@@ -1545,10 +1545,10 @@ Public Class FormMain
                 sTruncPos = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
-                Dim cmd12 As String = docXmlPath & " " & sTruncPos
+                Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
 
                 truncProc.StartInfo.FileName = "trunc.exe"
-                truncProc.StartInfo.Arguments = cmd12
+                truncProc.StartInfo.Arguments = cmdTrunc
                 truncProc.StartInfo.UseShellExecute = False
                 truncProc.StartInfo.RedirectStandardError = True
                 truncProc.StartInfo.RedirectStandardOutput = True
@@ -1571,9 +1571,9 @@ Public Class FormMain
                 PumpMessages()
 
                 Dim xmlRecProc As New System.Diagnostics.Process
-                Dim cmd2 As String = "--recover " & docXmlPath & " -o " & docXmlPath
+                Dim cmdRecover As String = "--recover " & docXmlPath & " -o " & docXmlPath
                 xmlRecProc.StartInfo.FileName = "xmllint.exe"
-                xmlRecProc.StartInfo.Arguments = cmd2
+                xmlRecProc.StartInfo.Arguments = cmdRecover
                 xmlRecProc.StartInfo.UseShellExecute = False
                 xmlRecProc.StartInfo.RedirectStandardError = True
                 xmlRecProc.StartInfo.RedirectStandardOutput = True
@@ -1601,12 +1601,12 @@ Public Class FormMain
 
 
                 Dim zipdoc As String = extractDir & "\qwr-repaired-" & UpdatedFileName
-                Dim cmd3 As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
+                Dim cmdZip As String = "-r " & """" & zipdoc & """" & " * -x zip.exe"
                 ChDir(extractDir)
 
                 Dim zipProc2 As New System.Diagnostics.Process
                 zipProc2.StartInfo.FileName = "zip.exe"
-                zipProc2.StartInfo.Arguments = cmd3
+                zipProc2.StartInfo.Arguments = cmdZip
                 zipProc2.StartInfo.UseShellExecute = False
                 zipProc2.StartInfo.CreateNoWindow = True
                 zipProc2.StartInfo.RedirectStandardError = True
