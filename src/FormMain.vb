@@ -187,7 +187,7 @@ Public Class FormMain
             If Not files Is Nothing Then
                 If files.Length > 0 Then
                     ' Only the first dropped item is used, and only if it is an existing file.
-                    Dim fileName As String = CType(files.GetValue(files.GetLowerBound(0)), String)
+                    Dim fileName As String = files(0)
                     If IO.File.Exists(fileName) Then
                         Me.txtInputFile.Text = fileName
                     End If
@@ -563,8 +563,7 @@ Public Class FormMain
                 ' 10234" with the default amount of 50 gives 10184. When n is 0 the value passed
                 ' is negative, -50 by default.
                 Dim truncPos As Int32 = System.Convert.ToInt32(n - txtTruncationAmount.Value)
-                Dim sTruncPos As String = String.Empty
-                sTruncPos = System.Convert.ToString(truncPos)
+                Dim sTruncPos As String = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
                 Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
@@ -911,8 +910,7 @@ Public Class FormMain
                 Integer.TryParse(str, n)
 
                 Dim truncPos As Int32 = System.Convert.ToInt32(n - txtTruncationAmount.Value)
-                Dim sTruncPos As String = String.Empty
-                sTruncPos = System.Convert.ToString(truncPos)
+                Dim sTruncPos As String = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
                 Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
@@ -1205,8 +1203,7 @@ Public Class FormMain
                 Integer.TryParse(str, n)
 
                 Dim truncPos As Int32 = System.Convert.ToInt32(n - txtTruncationAmount.Value)
-                Dim sTruncPos As String = String.Empty
-                sTruncPos = System.Convert.ToString(truncPos)
+                Dim sTruncPos As String = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
                 Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
@@ -1541,8 +1538,7 @@ Public Class FormMain
                 Integer.TryParse(str, n)
 
                 Dim truncPos As Int32 = System.Convert.ToInt32(n - txtTruncationAmount.Value)
-                Dim sTruncPos As String = String.Empty
-                sTruncPos = System.Convert.ToString(truncPos)
+                Dim sTruncPos As String = System.Convert.ToString(truncPos)
 
                 Dim truncProc As New System.Diagnostics.Process
                 Dim cmdTrunc As String = docXmlPath & " " & sTruncPos
@@ -1713,8 +1709,6 @@ Public Class FormMain
     ''' </summary>
     Public Function DelFromLeft(ByVal sChars As String, ByVal sLine As String) As String
 
-        Dim sReturnValue As String = ""
-
         ' Only when sChars occurs somewhere in sLine is anything removed. Otherwise sLine comes
         ' back unchanged, and an empty sLine comes back empty.
         If InStr(sLine, sChars) > 0 Then
@@ -1728,8 +1722,7 @@ Public Class FormMain
 
         End If
 
-        sReturnValue = sLine
-        Return sReturnValue
+        Return sLine
 
     End Function
 
