@@ -158,7 +158,7 @@ Public Class FormMain
 
     Private Sub miTryWordFix_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles miTryWordFix.Click
 
-        Impl_TryWordFix()
+        Impl_OpenWordFixUrl()
 
     End Sub
 
@@ -209,20 +209,6 @@ Public Class FormMain
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
 
         SelectFile()
-
-    End Sub
-
-    Private Sub Impl_TryWordFix()
-
-        Try
-            Dim proc As New System.Diagnostics.Process
-            proc.StartInfo.FileName = "http://www.cimaware.com/info/info.php?lang=en&id=AFFILIATE_ID&path=wordfix.html"
-            proc.StartInfo.Arguments = ""
-            proc.StartInfo.UseShellExecute = True
-            proc.Start()
-        Catch
-
-        End Try
 
     End Sub
 
