@@ -32,12 +32,10 @@ Public Class FormMain
 
 #Region " Properties "
 
-    Public Property AppName() As String
+    Public ReadOnly Property AppName() As String
         Get
             Return _strAppName
         End Get
-        Set(ByVal Value As String)
-        End Set
     End Property
 
 #End Region
